@@ -28,7 +28,7 @@ Public Class TelnetServer
         If Not Data = Chr (10) And Not Data = Chr (13) And Not Data = (Chr (13) + (Chr (10))) Then
             sender.sExtraData += Data
         End If
-        If Data = Chr (13) Or Data = Chr (10) Or Data = (Chr (13) + (Chr (10))) Then
+        If Data.EndsWith (Chr (13)) Or Data.EndsWith (Chr (10)) Then
             sender.sExtraData = Replace (sender.sExtraData, Chr (10), "")
             sender.sExtraData = Replace (sender.sExtraData, Chr (13), "")
             sender.sExtraData = Replace (sender.sExtraData, (Chr (13) + (Chr (10))), "")

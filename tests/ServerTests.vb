@@ -78,8 +78,10 @@ Public Class ServerTests
                     Assert.True(SpinWait.SpinUntil(Function() iChunks = iWant, 5000))
                 Next
                 Assert.Equal("look x", Receive(cClient, 6))
+                ' A whole line in one chunk, as a line-mode client sends it.
+                Send(cClient, "y" & vbCrLf)
             End Using
-            Assert.True(SpinWait.SpinUntil(Function() sCommands = "look|x|", 5000))
+            Assert.True(SpinWait.SpinUntil(Function() sCommands = "look|x|y|", 5000))
         Finally
             cTelnet.StopServer()
         End Try
