@@ -19,19 +19,19 @@ Public Class TelnetServer
     Private Sub cServer_DataReceived (sender As UserConnection, Data As String) Handles cServer.DataReceived
         If EchoMessage = True Then
             ' A chunk that is only a CR or only an LF is not echoed back.
-            If Not Data = Chr (10) And Not Data = Chr (13) Then
+            If Not Data = ControlChars.Lf And Not Data = ControlChars.Cr Then
                 sender.SendData (Data)
             End If
         End If
         RaiseEvent DataReceived (sender, Data)
         ' Handle the incoming data
-        If Not Data = Chr (10) And Not Data = Chr (13) And Not Data = (Chr (13) + (Chr (10))) Then
+        If Not Data = ControlChars.Lf And Not Data = ControlChars.Cr And Not Data = ControlChars.CrLf Then
             sender.sExtraData += Data
         End If
-        If Data.EndsWith (Chr (13)) Or Data.EndsWith (Chr (10)) Then
-            sender.sExtraData = Replace (sender.sExtraData, Chr (10), "")
-            sender.sExtraData = Replace (sender.sExtraData, Chr (13), "")
-            sender.sExtraData = Replace (sender.sExtraData, (Chr (13) + (Chr (10))), "")
+        If Data.EndsWith (ControlChars.Cr) Or Data.EndsWith (ControlChars.Lf) Then
+            sender.sExtraData = Replace (sender.sExtraData, ControlChars.Lf, "")
+            sender.sExtraData = Replace (sender.sExtraData, ControlChars.Cr, "")
+            sender.sExtraData = Replace (sender.sExtraData, ControlChars.CrLf, "")
             sender.sExtraData = Trim (sender.sExtraData)
             ' Blank or whitespace-only lines raise no command; the buffer is cleared only after a
             ' command is raised.
@@ -53,6 +53,6 @@ Public Class TelnetServer
     Public Sub New()
         cServer.Port = 23
         ' Two CR LF pairs leave a blank line after the greeting.
-        WelcomeMessage = "Welcome to my Telnet Server" & Chr (13) & Chr (10) & Chr (13) & Chr (10)
+        WelcomeMessage = "Welcome to my Telnet Server" & ControlChars.CrLf & ControlChars.CrLf
     End Sub
 End Class
